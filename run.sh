@@ -1,0 +1,13 @@
+#!/bin/sh
+# Builds the patcher and the ndstool stand-in, puts the tools and the patch archive into
+# "$TEMP/twewy-esp" and starts the patcher with Mono on the current DISPLAY.
+set -e
+cd "$(dirname "$0")"
+dotnet build src -nologo -v q
+dotnet build stubs/ndstool -nologo -v q
+export TEMP="${TEMP:-/tmp/parcheador}" MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
+mkdir -p "$TEMP/twewy-esp"
+cp stubs/ndstool/bin/Debug/net48/ndstool.exe stubs/7za.exe "$TEMP/twewy-esp/"
+rm -f "$TEMP/twewy-esp/patch.7z"
+(cd stubs && 7za a -bd "$TEMP/twewy-esp/patch.7z" patch >/dev/null)
+exec mono src/bin/Debug/net48/ParcheadorTWEWYFinal.exe
