@@ -1,0 +1,128 @@
+Imports Parcheador_TWEWY_Final
+
+Public Class PatchingTests
+    ReadOnly Patch As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "patch"))
+
+    'Picks the image in the open dialog that "Parchear" shows
+    Sub ChooseImage(ByVal Main As Form1, ByVal Image As String)
+        Main.OpenFileDialog1.FileName = Image
+        Answer("Cargar ROM para parchear", Sub(Dialog) Dialog.AcceptButton.PerformClick())
+    End Sub
+
+    <Fact>
+    Sub SpanishVoicesPatchTheWholeTreeAndSaveA128MiBImage()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            ChooseImage(Main, MakeImage("AWLP"))
+                            Main.SaveFileDialog1.FileName = Path.Combine(Temp, "TWEWY_ESP.nds")
+                            Answer("Guardar ROM parcheada", Sub(Dialog) Dialog.AcceptButton.PerformClick())
+                            Main.Button1.PerformClick()
+                            Assert.False(Main.Button1.Visible)
+                            WaitFor(Function() Main.Button1.Visible)
+
+                            Dim Saved As Byte() = File.ReadAllBytes(Main.SaveFileDialog1.FileName)
+                            Assert.Equal(134217728L, Saved.Length)
+                            Assert.All(Saved.Skip(BitConverter.ToInt32(Saved, &H80)), Sub(Padding) Assert.Equal(CByte(&H30), Padding))
+                            Unpack(Main.SaveFileDialog1.FileName, Path.Combine(Temp, "saved"))
+                            For Each Patched As String In Directory.GetFiles(Path.Combine(Patch, "data"), "*", SearchOption.AllDirectories).Append(Path.Combine(Patch, "banner.bin"))
+                                Assert.Equal(File.ReadAllBytes(Patched), File.ReadAllBytes(Path.Combine(Temp, "saved", Patched.Substring(Patch.Length + 1))))
+                            Next
+                            Assert.Equal(File.ReadAllBytes(Path.Combine(Patch, "header.bin")).Take(&H10), File.ReadAllBytes(Path.Combine(Temp, "saved", "header.bin")).Take(&H10))
+                            Assert.Equal("original data/Apl_Hir/propio.txt", File.ReadAllText(Path.Combine(Temp, "saved", "data", "Apl_Hir", "propio.txt")))
+                            Assert.Equal("original data/Otro/propio.txt", File.ReadAllText(Path.Combine(Temp, "saved", "data", "Otro", "propio.txt")))
+                            Assert.Equal("overlay", File.ReadAllText(Path.Combine(Temp, "saved", "overlay", "overlay_0000.bin")))
+                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Sub EnglishVoicesApplyOnlyBannerHeaderAndAplFoldersAndCancellingTheSaveBringsTheButtonsBack()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            Main.RadioButton_VocesInglesas.Checked = True
+                            ChooseImage(Main, MakeImage("AWLP"))
+                            Dim Parts As String = Path.Combine(Temp, "patched")
+                            Answer("Guardar ROM parcheada", Sub(Dialog)
+                                                                Unpack(Path.Combine(Work, "patched.nds"), Parts)
+                                                                Dialog.CancelButton.PerformClick()
+                                                            End Sub)
+                            Dim Cancelled As Boolean = False
+                            Answer("Operación detenida", Sub(Message)
+                                                             Cancelled = True
+                                                             Message.AcceptButton.PerformClick()
+                                                         End Sub)
+                            Main.Button1.PerformClick()
+                            WaitFor(Function() Main.Button1.Visible)
+
+                            Assert.Equal(File.ReadAllBytes(Path.Combine(Patch, "banner.bin")), File.ReadAllBytes(Path.Combine(Parts, "banner.bin")))
+                            Assert.Equal(File.ReadAllBytes(Path.Combine(Patch, "header.bin")).Take(&H10), File.ReadAllBytes(Path.Combine(Parts, "header.bin")).Take(&H10))
+                            For Each Folder As String In Directory.GetDirectories(Path.Combine(Patch, "data"))
+                                Assert.Equal(File.ReadAllText(Path.Combine(Folder, "muestra.txt")), File.ReadAllText(Path.Combine(Parts, "data", Path.GetFileName(Folder), "muestra.txt")))
+                            Next
+                            Assert.False(File.Exists(Path.Combine(Parts, "data", "muestra.txt")))
+                            Assert.Equal("original data/Apl_Hir/propio.txt", File.ReadAllText(Path.Combine(Parts, "data", "Apl_Hir", "propio.txt")))
+                            Assert.Equal("original data/Otro/propio.txt", File.ReadAllText(Path.Combine(Parts, "data", "Otro", "propio.txt")))
+
+                            Assert.True(Cancelled)
+                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
+                            Assert.False(Directory.Exists(Path.Combine(Work, "patch")))
+                            Assert.True(Main.Button2.Enabled And Main.RadioButton_VocesEspañolas.Enabled And Main.RadioButton_VocesInglesas.Enabled)
+                            Assert.Equal("0%", Main.Label1.Text)
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Sub ImageWithoutTheGameCodeIsRefused()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            ChooseImage(Main, MakeImage("AXYZ"))
+                            Dim Refused As Boolean = False
+                            Answer("La ROM seleccionada no es válida.", Sub(Message)
+                                                                            Refused = True
+                                                                            Message.AcceptButton.PerformClick()
+                                                                        End Sub)
+                            Main.Button1.PerformClick()
+                            Assert.True(Refused)
+                            Assert.False(Main.BackgroundWorker1.IsBusy Or Main.BackgroundWorker2.IsBusy)
+                            Assert.True(Main.Button1.Visible And Main.Button2.Enabled)
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Sub DamagedImageShowsTheErrorRemovesTheWorkFoldersAndBringsTheButtonsBack()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            'The header has the game code, but its ARM9 size runs past the end of the image
+                            Dim Damaged As Byte() = Header("AWLP")
+                            BitConverter.GetBytes(&H100000).CopyTo(Damaged, &H2C)
+                            File.WriteAllBytes(Path.Combine(Temp, "dañada.nds"), Damaged)
+                            ChooseImage(Main, Path.Combine(Temp, "dañada.nds"))
+                            Dim Failed As Boolean = False
+                            Answer("Error", Sub(Message)
+                                                Failed = True
+                                                Message.AcceptButton.PerformClick()
+                                            End Sub)
+                            Main.Button1.PerformClick()
+                            WaitFor(Function() Main.Button1.Visible)
+                            Assert.True(Failed)
+                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
+                            Assert.False(Directory.Exists(Path.Combine(Work, "patch")))
+                            Assert.True(Main.Button2.Enabled And Main.RadioButton_VocesEspañolas.Enabled And Main.RadioButton_VocesInglesas.Enabled)
+                            Assert.False(Main.PictureBox2.Visible)
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Sub SavePadsAnImageNearTheLimitToExactly128MiB()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            Using Patched As FileStream = File.Create(Path.Combine(Work, "patched.nds"))
+                                Patched.SetLength(134217728 - 1026)
+                            End Using
+                            Main.SaveFileDialog1.FileName = Path.Combine(Temp, "TWEWY_ESP.nds")
+                            Main.BackgroundWorkerS.RunWorkerAsync()
+                            WaitFor(Function() Not Main.BackgroundWorkerS.IsBusy)
+                            Assert.Equal(134217728L, New FileInfo(Main.SaveFileDialog1.FileName).Length)
+                        End Sub)
+    End Sub
+End Class
