@@ -6,12 +6,12 @@
 ''' PATH for the exit's cmd. Dialogs are answered by title from a timer on that thread.
 ''' </summary>
 Module Harness
-    ReadOnly Stubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs"))
+    Public ReadOnly Stubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs"))
     ReadOnly Tools As String = AppDomain.CurrentDomain.BaseDirectory
     Public Temp As String
     Public Work As String
-    'One thread runs every test: WinForms under Mono posts all worker events to the thread of its first context
     ReadOnly Polls As New List(Of Windows.Forms.Timer)
+    'One thread runs every test: WinForms under Mono posts all worker events to the thread of its first context
     ReadOnly Bodies As New Concurrent.BlockingCollection(Of Action)
     ReadOnly Ui As Thread = StartUi()
 

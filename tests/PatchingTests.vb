@@ -1,12 +1,30 @@
 Imports Parcheador_TWEWY_Final
 
 Public Class PatchingTests
-    ReadOnly Patch As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "patch"))
+    ReadOnly Patch As String = Path.Combine(Stubs, "patch")
 
     'Picks the image in the open dialog that "Parchear" shows
     Sub ChooseImage(ByVal Main As Form1, ByVal Image As String)
         Main.OpenFileDialog1.FileName = Image
         Answer("Cargar ROM para parchear", Sub(Dialog) Dialog.AcceptButton.PerformClick())
+    End Sub
+
+    'Accepts the message with this title; the function returned tells whether it was shown
+    Function Acknowledge(ByVal Title As String) As Func(Of Boolean)
+        Dim Shown As Boolean = False
+        Answer(Title, Sub(Message)
+                          Shown = True
+                          Message.AcceptButton.PerformClick()
+                      End Sub)
+        Return Function() Shown
+    End Function
+
+    'After a run the work folders are gone and a new run can start
+    Sub AssertReadyAgain(ByVal Main As Form1)
+        Assert.False(Directory.Exists(Path.Combine(Work, "rom")) Or Directory.Exists(Path.Combine(Work, "patch")))
+        Assert.True(Main.Button1.Visible And Main.Button2.Enabled And Main.RadioButton_VocesEspañolas.Enabled And Main.RadioButton_VocesInglesas.Enabled)
+        Assert.False(Main.PictureBox2.Visible)
+        Assert.Equal("0%", Main.Label1.Text)
     End Sub
 
     <Fact>
@@ -31,7 +49,7 @@ Public Class PatchingTests
                             Assert.Equal("original data/Apl_Hir/propio.txt", File.ReadAllText(Path.Combine(Temp, "saved", "data", "Apl_Hir", "propio.txt")))
                             Assert.Equal("original data/Otro/propio.txt", File.ReadAllText(Path.Combine(Temp, "saved", "data", "Otro", "propio.txt")))
                             Assert.Equal("overlay", File.ReadAllText(Path.Combine(Temp, "saved", "overlay", "overlay_0000.bin")))
-                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
+                            AssertReadyAgain(Main)
                         End Sub)
     End Sub
 
@@ -46,11 +64,7 @@ Public Class PatchingTests
                                                                 Unpack(Path.Combine(Work, "patched.nds"), Parts)
                                                                 Dialog.CancelButton.PerformClick()
                                                             End Sub)
-                            Dim Cancelled As Boolean = False
-                            Answer("Operación detenida", Sub(Message)
-                                                             Cancelled = True
-                                                             Message.AcceptButton.PerformClick()
-                                                         End Sub)
+                            Dim Cancelled As Func(Of Boolean) = Acknowledge("Operación detenida")
                             Main.Button1.PerformClick()
                             WaitFor(Function() Main.Button1.Visible)
 
@@ -63,11 +77,8 @@ Public Class PatchingTests
                             Assert.Equal("original data/Apl_Hir/propio.txt", File.ReadAllText(Path.Combine(Parts, "data", "Apl_Hir", "propio.txt")))
                             Assert.Equal("original data/Otro/propio.txt", File.ReadAllText(Path.Combine(Parts, "data", "Otro", "propio.txt")))
 
-                            Assert.True(Cancelled)
-                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
-                            Assert.False(Directory.Exists(Path.Combine(Work, "patch")))
-                            Assert.True(Main.Button2.Enabled And Main.RadioButton_VocesEspañolas.Enabled And Main.RadioButton_VocesInglesas.Enabled)
-                            Assert.Equal("0%", Main.Label1.Text)
+                            Assert.True(Cancelled())
+                            AssertReadyAgain(Main)
                         End Sub)
     End Sub
 
@@ -76,13 +87,9 @@ Public Class PatchingTests
         RunInWorkFolder(Sub()
                             Dim Main As Form1 = ShowMainForm()
                             ChooseImage(Main, MakeImage("AXYZ"))
-                            Dim Refused As Boolean = False
-                            Answer("La ROM seleccionada no es válida.", Sub(Message)
-                                                                            Refused = True
-                                                                            Message.AcceptButton.PerformClick()
-                                                                        End Sub)
+                            Dim Refused As Func(Of Boolean) = Acknowledge("La ROM seleccionada no es válida.")
                             Main.Button1.PerformClick()
-                            Assert.True(Refused)
+                            Assert.True(Refused())
                             Assert.False(Main.BackgroundWorker1.IsBusy Or Main.BackgroundWorker2.IsBusy)
                             Assert.True(Main.Button1.Visible And Main.Button2.Enabled)
                         End Sub)
@@ -97,18 +104,11 @@ Public Class PatchingTests
                             BitConverter.GetBytes(&H100000).CopyTo(Damaged, &H2C)
                             File.WriteAllBytes(Path.Combine(Temp, "dañada.nds"), Damaged)
                             ChooseImage(Main, Path.Combine(Temp, "dañada.nds"))
-                            Dim Failed As Boolean = False
-                            Answer("Error", Sub(Message)
-                                                Failed = True
-                                                Message.AcceptButton.PerformClick()
-                                            End Sub)
+                            Dim Failed As Func(Of Boolean) = Acknowledge("Error")
                             Main.Button1.PerformClick()
                             WaitFor(Function() Main.Button1.Visible)
-                            Assert.True(Failed)
-                            Assert.False(Directory.Exists(Path.Combine(Work, "rom")))
-                            Assert.False(Directory.Exists(Path.Combine(Work, "patch")))
-                            Assert.True(Main.Button2.Enabled And Main.RadioButton_VocesEspañolas.Enabled And Main.RadioButton_VocesInglesas.Enabled)
-                            Assert.False(Main.PictureBox2.Visible)
+                            Assert.True(Failed())
+                            AssertReadyAgain(Main)
                         End Sub)
     End Sub
 

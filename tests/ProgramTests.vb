@@ -15,15 +15,19 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Sub AcercaDeShowsTheTitleAndVersion()
+    Sub AcercaDeShowsTheTitleAndVersionUntilParchearOrAceptarClosesIt()
         RunInWorkFolder(Sub()
                             Dim Main As Form1 = ShowMainForm()
                             Main.Button2.PerformClick()
                             Dim About As AboutBox1 = Application.OpenForms.OfType(Of AboutBox1).Single()
                             Assert.Equal(Main.Text, About.LabelTitle.Text)
                             Assert.Equal("Versión " & GetType(Form1).Assembly.GetName().Version.ToString(), About.LabelVersion.Text)
-                            About.OKButton.PerformClick()
+                            Answer("Cargar ROM para parchear", Sub(Dialog) Dialog.CancelButton.PerformClick())
+                            Main.Button1.PerformClick()
                             Assert.True(About.IsDisposed)
+                            Main.Button2.PerformClick()
+                            Application.OpenForms.OfType(Of AboutBox1).Single().OKButton.PerformClick()
+                            Assert.Empty(Application.OpenForms.OfType(Of AboutBox1))
                         End Sub)
     End Sub
 
