@@ -6,8 +6,5 @@ cd "$(dirname "$0")"
 dotnet build src -nologo -v q
 dotnet build stubs/ndstool -nologo -v q
 export TEMP="${TEMP:-/tmp/parcheador}" MONO_IOMAP=all PATH="$PWD/stubs:$PATH"
-mkdir -p "$TEMP/twewy-esp"
-cp stubs/ndstool/bin/Debug/net48/ndstool.exe stubs/7za.exe "$TEMP/twewy-esp/"
-rm -f "$TEMP/twewy-esp/patch.7z"
-(cd stubs && 7za a -bd "$TEMP/twewy-esp/patch.7z" patch >/dev/null)
+stubs/stage "$TEMP/twewy-esp"
 exec mono src/bin/Debug/net48/ParcheadorTWEWYFinal.exe

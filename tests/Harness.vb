@@ -2,12 +2,11 @@
 
 ''' <summary>
 ''' Runs each test on the one UI thread, as the program runs its window, in a fresh TEMP laid out
-''' like the start command's: ndstool.exe, 7za.exe and patch.7z in TEMP/twewy-esp, and stubs/ on
-''' PATH for the exit's cmd. Dialogs are answered by title from a timer on that thread.
+''' by the start command's stubs/stage (ndstool.exe, 7za.exe and patch.7z in TEMP/twewy-esp), and
+''' stubs/ on PATH for the exit's cmd. Dialogs are answered by title from a timer on that thread.
 ''' </summary>
 Module Harness
     Public ReadOnly Stubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs"))
-    ReadOnly Tools As String = AppDomain.CurrentDomain.BaseDirectory
     Public Temp As String
     Public Work As String
     ReadOnly Polls As New List(Of Windows.Forms.Timer)
@@ -30,12 +29,9 @@ Module Harness
     Sub RunInWorkFolder(ByVal Body As Action)
         Temp = Path.Combine(Path.GetTempPath(), "parcheador-" & Guid.NewGuid().ToString("N"))
         Work = Path.Combine(Temp, "twewy-esp")
-        Directory.CreateDirectory(Work)
         Environment.SetEnvironmentVariable("TEMP", Temp)
         If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Stubs) Then Environment.SetEnvironmentVariable("PATH", Stubs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-        File.Copy(Path.Combine(Tools, "ndstool.exe"), Path.Combine(Work, "ndstool.exe"))
-        File.Copy(Path.Combine(Stubs, "7za.exe"), Path.Combine(Work, "7za.exe"))
-        Run("7za", "a -bso0 -bsp0 """ & Path.Combine(Work, "patch.7z") & """ patch", Stubs)
+        Run("sh", """" & Path.Combine(Stubs, "stage") & """ """ & Work & """")
         Dim Failure As Exception = Nothing
         Dim Done As New ManualResetEventSlim()
         Bodies.Add(Sub()
@@ -87,8 +83,8 @@ Module Harness
         Return Main
     End Function
 
-    Sub Run(ByVal Program As String, ByVal Arguments As String, Optional ByVal Folder As String = "")
-        Using Tool As Process = Process.Start(New ProcessStartInfo(Program, Arguments) With {.UseShellExecute = False, .WorkingDirectory = Folder})
+    Sub Run(ByVal Program As String, ByVal Arguments As String)
+        Using Tool As Process = Process.Start(New ProcessStartInfo(Program, Arguments) With {.UseShellExecute = False})
             Tool.WaitForExit()
             If Tool.ExitCode <> 0 Then Throw New Exception(Program & " " & Arguments & " failed")
         End Using
@@ -124,13 +120,13 @@ Module Harness
             File.WriteAllText(Path.Combine(Parts, Name), "original " & Name)
         Next
         Dim Image As String = Path.Combine(Temp, "imagen.nds")
-        Run(Path.Combine(Tools, "ndstool.exe"), "-c """ & Image & """" & PartOptions(Parts))
+        Run(Path.Combine(Work, "ndstool.exe"), "-c """ & Image & """" & PartOptions(Parts))
         Return Image
     End Function
 
     Sub Unpack(ByVal Image As String, ByVal Parts As String)
         Directory.CreateDirectory(Parts)
-        Run(Path.Combine(Tools, "ndstool.exe"), "-x """ & Image & """" & PartOptions(Parts))
+        Run(Path.Combine(Work, "ndstool.exe"), "-x """ & Image & """" & PartOptions(Parts))
     End Sub
 
     Function PartOptions(ByVal Parts As String) As String
