@@ -96,7 +96,8 @@ Public Class Form1
             Shell("""" & Environ("TEMP") & "\twewy-esp\ndstool.exe"" -c """ & Environ("TEMP") & "\twewy-esp\patched.nds"" -9 """ & Environ("TEMP") & "\twewy-esp\rom\arm9.bin"" -7 """ & Environ("TEMP") & "\twewy-esp\rom\arm7.bin"" -y9 """ & Environ("TEMP") & "\twewy-esp\rom\y9.bin"" -y7 """ & Environ("TEMP") & "\twewy-esp\rom\y7.bin"" -d """ & Environ("TEMP") & "\twewy-esp\rom\data"" -y """ & Environ("TEMP") & "\twewy-esp\rom\overlay"" -t """ & Environ("TEMP") & "\twewy-esp\rom\banner.bin"" -h """ & Environ("TEMP") & "\twewy-esp\rom\header.bin""", AppWinStyle.Hide, True)
             BackgroundWorker1.ReportProgress(100)
         Catch ex As Exception
-            'Error catching routine
+            'Error catching routine: the error is handed on to RunWorkerCompleted as e.Error
+            Throw
         End Try
     End Sub
 
@@ -106,9 +107,9 @@ Public Class Form1
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        ' Success is judged only by whether patched.nds exists. Any failure in the steps before it
-        ' shows up here as the error branch.
-        If My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then
+        ' Success needs a run with no error and a patched.nds. Any failure in the steps before it
+        ' shows up here as the error branch, even when an earlier run left a patched.nds behind.
+        If e.Error Is Nothing And My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then
             Me.Show()
             If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
                 BackgroundWorkerS.RunWorkerAsync()
@@ -164,7 +165,8 @@ Public Class Form1
             Shell("""" & Environ("TEMP") & "\twewy-esp\ndstool.exe"" -c """ & Environ("TEMP") & "\twewy-esp\patched.nds"" -9 """ & Environ("TEMP") & "\twewy-esp\rom\arm9.bin"" -7 """ & Environ("TEMP") & "\twewy-esp\rom\arm7.bin"" -y9 """ & Environ("TEMP") & "\twewy-esp\rom\y9.bin"" -y7 """ & Environ("TEMP") & "\twewy-esp\rom\y7.bin"" -d """ & Environ("TEMP") & "\twewy-esp\rom\data"" -y """ & Environ("TEMP") & "\twewy-esp\rom\overlay"" -t """ & Environ("TEMP") & "\twewy-esp\rom\banner.bin"" -h """ & Environ("TEMP") & "\twewy-esp\rom\header.bin""", AppWinStyle.Hide, True)
             BackgroundWorker2.ReportProgress(100)
         Catch ex As Exception
-            'Error catching routine
+            'Error catching routine: the error is handed on to RunWorkerCompleted as e.Error
+            Throw
         End Try
     End Sub
 
@@ -174,7 +176,7 @@ Public Class Form1
     End Sub
 
     Private Sub BackgroundWorker2_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
-        If My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then
+        If e.Error Is Nothing And My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then
             Me.Show()
             If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
                 BackgroundWorkerS.RunWorkerAsync()
@@ -221,11 +223,12 @@ Public Class Form1
     End Sub
 
     Private Sub BackgroundWorkerS_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorkerS.RunWorkerCompleted
-        ' This runs whether or not the save worked. patched.nds is normally gone after the move,
-        ' and the check covers a move that did not happen.
+        ' This runs whether or not the save worked. patched.nds is normally gone after the move;
+        ' when the move failed the user is told and patched.nds is kept, so the result is not lost.
+        If e.Error IsNot Nothing Then MsgBox("No se ha podido guardar la ROM parcheada: " & e.Error.Message & vbCrLf & vbCrLf & "La ROM parcheada sigue en «" & Environ("TEMP") & "\twewy-esp\patched.nds».", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Error")
         If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
         If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-        If My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then My.Computer.FileSystem.DeleteFile(Environ("TEMP") & "\twewy-esp\patched.nds")
+        If e.Error Is Nothing And My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then My.Computer.FileSystem.DeleteFile(Environ("TEMP") & "\twewy-esp\patched.nds")
         Button2.Enabled = True
         Button1.Visible = True
         RadioButton_VocesEspañolas.Enabled = True

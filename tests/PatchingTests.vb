@@ -125,4 +125,21 @@ Public Class PatchingTests
                             Assert.Equal(134217728L, New FileInfo(Main.SaveFileDialog1.FileName).Length)
                         End Sub)
     End Sub
+
+    <Fact>
+    Sub AFailedSaveIsReportedAndKeepsThePatchedImage()
+        RunInWorkFolder(Sub()
+                            Dim Main As Form1 = ShowMainForm()
+                            Using Patched As FileStream = File.Create(Path.Combine(Work, "patched.nds"))
+                                Patched.SetLength(134217728 - 1024)
+                            End Using
+                            'A folder that no one may write to, not even root
+                            Main.SaveFileDialog1.FileName = "/proc/TWEWY_ESP.nds"
+                            Dim Failed As Func(Of Boolean) = Acknowledge("Error")
+                            Main.BackgroundWorkerS.RunWorkerAsync()
+                            WaitFor(Function() Not Main.BackgroundWorkerS.IsBusy)
+                            Assert.True(Failed())
+                            Assert.Equal(134217728L, New FileInfo(Path.Combine(Work, "patched.nds")).Length)
+                        End Sub)
+    End Sub
 End Class
