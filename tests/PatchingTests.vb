@@ -112,16 +112,21 @@ Public Class PatchingTests
                         End Sub)
     End Sub
 
+    'Saves a patched.nds of this size to Target through the save worker
+    Sub SavePatched(ByVal Main As Form1, ByVal Size As Long, ByVal Target As String)
+        Using Patched As FileStream = File.Create(Path.Combine(Work, "patched.nds"))
+            Patched.SetLength(Size)
+        End Using
+        Main.SaveFileDialog1.FileName = Target
+        Main.BackgroundWorkerS.RunWorkerAsync()
+        WaitFor(Function() Not Main.BackgroundWorkerS.IsBusy)
+    End Sub
+
     <Fact>
     Sub SavePadsAnImageNearTheLimitToExactly128MiB()
         RunInWorkFolder(Sub()
                             Dim Main As Form1 = ShowMainForm()
-                            Using Patched As FileStream = File.Create(Path.Combine(Work, "patched.nds"))
-                                Patched.SetLength(134217728 - 1026)
-                            End Using
-                            Main.SaveFileDialog1.FileName = Path.Combine(Temp, "TWEWY_ESP.nds")
-                            Main.BackgroundWorkerS.RunWorkerAsync()
-                            WaitFor(Function() Not Main.BackgroundWorkerS.IsBusy)
+                            SavePatched(Main, 134217728 - 1026, Path.Combine(Temp, "TWEWY_ESP.nds"))
                             Assert.Equal(134217728L, New FileInfo(Main.SaveFileDialog1.FileName).Length)
                         End Sub)
     End Sub
@@ -130,14 +135,9 @@ Public Class PatchingTests
     Sub AFailedSaveIsReportedAndKeepsThePatchedImage()
         RunInWorkFolder(Sub()
                             Dim Main As Form1 = ShowMainForm()
-                            Using Patched As FileStream = File.Create(Path.Combine(Work, "patched.nds"))
-                                Patched.SetLength(134217728 - 1024)
-                            End Using
-                            'A folder that no one may write to, not even root
-                            Main.SaveFileDialog1.FileName = "/proc/TWEWY_ESP.nds"
                             Dim Failed As Func(Of Boolean) = Acknowledge("Error")
-                            Main.BackgroundWorkerS.RunWorkerAsync()
-                            WaitFor(Function() Not Main.BackgroundWorkerS.IsBusy)
+                            'A folder that no one may write to, not even root
+                            SavePatched(Main, 134217728 - 1024, "/proc/TWEWY_ESP.nds")
                             Assert.True(Failed())
                             Assert.Equal(134217728L, New FileInfo(Path.Combine(Work, "patched.nds")).Length)
                         End Sub)
