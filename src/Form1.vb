@@ -47,14 +47,14 @@ Public Class Form1
             ' With only -h, ndstool writes just the header. The True argument blocks until ndstool
             ' exits, so the file is complete before it is searched.
             Shell("""" & Environ("TEMP") & "\twewy-esp\ndstool.exe"" -x """ & OpenFileDialog1.FileName & """ -h """ & Environ("TEMP") & "\twewy-esp\code-check\header.bin""", AppWinStyle.Hide, True)
-            Dim _FileExists2 As Boolean = False
+            Dim ValidRom As Boolean = False
             ' The image is accepted only if some top-level file in the check folder contains
             ' "AWLP". Any match sets the flag, and zero matches rejects it.
-            Dim _Del2 As Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.FindInFiles(Environ("TEMP") & "\twewy-esp\code-check", "AWLP", False, FileIO.SearchOption.SearchTopLevelOnly)
-            For Each _File2 In _Del2
-                _FileExists2 = True
+            Dim MatchingFiles As Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.FindInFiles(Environ("TEMP") & "\twewy-esp\code-check", "AWLP", False, FileIO.SearchOption.SearchTopLevelOnly)
+            For Each MatchingFile In MatchingFiles
+                ValidRom = True
             Next
-            If (_FileExists2 = True) Then
+            If (ValidRom = True) Then
                 ' Every start control is disabled while a worker runs, so no second run can begin
                 ' on a busy worker.
                 Button2.Enabled = False
@@ -249,7 +249,7 @@ Public Class Form1
     ''' The first close is cancelled to run the fade-out. Timer2 sets Faded and calls Close again,
     ''' and only that second close removes the working folder.
     ''' </summary>
-    Private Sub Form1_FormClosing1(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Form1_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Faded = False Then
             e.Cancel = True
             Timer2.Start()
