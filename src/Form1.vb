@@ -103,7 +103,7 @@ Public Class Form1
 
     Private Sub BackgroundWorker1_ProgressChanged(sender As System.Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         ProgressBar1.Value = e.ProgressPercentage
-        Label1.Text = CStr(e.ProgressPercentage & "%")
+        Label1.Text = e.ProgressPercentage & "%"
     End Sub
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
@@ -117,8 +117,8 @@ Public Class Form1
                 MsgBox("Guardado de la ROM parcheada cancelado.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Operación detenida")
                 ' Cancelling removes the work folders so the next run starts from a fresh
                 ' extraction.
-                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\rom", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\patch", FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Button2.Enabled = True
                 Button1.Visible = True
                 RadioButton_VocesEspañolas.Enabled = True
@@ -128,8 +128,8 @@ Public Class Form1
             End If
         Else
             MsgBox("Ha ocurrido un problema al intentar parchear el archivo. Asegúrate de que ningún tipo de antivirus/firewall esté bloqueando el parcheador e inténtalo de nuevo.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Error")
-            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
+            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\rom", FileIO.DeleteDirectoryOption.DeleteAllContents)
+            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\patch", FileIO.DeleteDirectoryOption.DeleteAllContents)
             Button2.Enabled = True
             Button1.Visible = True
             RadioButton_VocesEspañolas.Enabled = True
@@ -172,7 +172,7 @@ Public Class Form1
 
     Private Sub BackgroundWorker2_ProgressChanged(sender As System.Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker2.ProgressChanged
         ProgressBar1.Value = e.ProgressPercentage
-        Label1.Text = CStr(e.ProgressPercentage & "%")
+        Label1.Text = e.ProgressPercentage & "%"
     End Sub
 
     Private Sub BackgroundWorker2_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
@@ -182,8 +182,8 @@ Public Class Form1
                 BackgroundWorkerS.RunWorkerAsync()
             Else
                 MsgBox("Guardado de la ROM parcheada cancelado.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation, "Operación detenida")
-                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\rom", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\patch", FileIO.DeleteDirectoryOption.DeleteAllContents)
                 Button2.Enabled = True
                 Button1.Visible = True
                 RadioButton_VocesEspañolas.Enabled = True
@@ -193,8 +193,8 @@ Public Class Form1
             End If
         Else
             MsgBox("Ha ocurrido un problema al intentar parchear el archivo. Asegúrate de que ningún tipo de antivirus/firewall esté bloqueando el parcheador e inténtalo de nuevo.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Error")
-            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
+            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\rom", FileIO.DeleteDirectoryOption.DeleteAllContents)
+            If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\patch", FileIO.DeleteDirectoryOption.DeleteAllContents)
             Button2.Enabled = True
             Button1.Visible = True
             RadioButton_VocesEspañolas.Enabled = True
@@ -206,7 +206,6 @@ Public Class Form1
 
     Private Sub BackgroundWorkerS_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorkerS.DoWork
         ' 134217728 bytes is 128 MiB (2^27), the size the saved image is padded to.
-        Dim Size As Long = 134217728 - My.Computer.FileSystem.GetFileInfo(Environ("TEMP") & "\twewy-esp\patched.nds").Length
         ' Bulk appends of 1024 bytes run while the file is under 134216704 bytes, which is 1024
         ' below 128 MiB, so they never pass it. Single-byte appends then bring it to exactly
         ' 134217728.
@@ -226,8 +225,8 @@ Public Class Form1
         ' This runs whether or not the save worked. patched.nds is normally gone after the move;
         ' when the move failed the user is told and patched.nds is kept, so the result is not lost.
         If e.Error IsNot Nothing Then MsgBox("No se ha podido guardar la ROM parcheada: " & e.Error.Message & vbCrLf & vbCrLf & "La ROM parcheada sigue en «" & Environ("TEMP") & "\twewy-esp\patched.nds».", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "Error")
-        If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\rom"), FileIO.DeleteDirectoryOption.DeleteAllContents)
-        If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory((Environ("TEMP") & "\twewy-esp\patch"), FileIO.DeleteDirectoryOption.DeleteAllContents)
+        If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\rom") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\rom", FileIO.DeleteDirectoryOption.DeleteAllContents)
+        If My.Computer.FileSystem.DirectoryExists(Environ("TEMP") & "\twewy-esp\patch") = True Then My.Computer.FileSystem.DeleteDirectory(Environ("TEMP") & "\twewy-esp\patch", FileIO.DeleteDirectoryOption.DeleteAllContents)
         If e.Error Is Nothing And My.Computer.FileSystem.FileExists(Environ("TEMP") & "\twewy-esp\patched.nds") = True Then My.Computer.FileSystem.DeleteFile(Environ("TEMP") & "\twewy-esp\patched.nds")
         Button2.Enabled = True
         Button1.Visible = True
